@@ -476,7 +476,7 @@ Partial Class PluginForm
     ''' <summary>
     '''     Enter key pressed: check item(s) selected
     ''' </summary>
-    Private Sub lbFileSelect_KeyPress(sender As Object, e As KeyPressEventArgs) Handles lbFileSelect.KeyPress
+    Private Sub lbFileSelect_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles lbFileSelect.KeyPress
         If (e.KeyChar = ChrW(13)) Then
             ItemSelected()
             ' Marks the Enter key as handled so the listbox does not process it further.
