@@ -749,7 +749,7 @@ Class GCode
             Dim word As String
 
             'Read Subprogs
-            tbStatusText.AppendText("Analyzing ... ")
+            tbStatusText.Invoke(Sub() tbStatusText.AppendText("Analyzing ... "))
             m99subs = New List(Of Subroutine)
             'Part 1: Search and list all subroutines and their start and end position
             pbStatusBar.Maximum = UBound(aCodeFile)
@@ -795,12 +795,12 @@ Class GCode
                     Exit Sub
                 End If
             Next
-            tbStatusText.AppendText("OK" & vbCrLf)
+            tbStatusText.Invoke(Sub() tbStatusText.AppendText("OK" & vbCrLf))
             ' If any step has written "Err!" into the status text, the whole log is shown.
             If InStr(tbStatusText.Text, "Err!") <> 0 Then MsgBox(tbStatusText.Text)
 
 
-            tbStatusText.AppendText("Generating path ... ")
+            tbStatusText.Invoke(Sub() tbStatusText.AppendText("Generating path ... "))
             'Part 2: Now generate the Path
             llastpoint = New Point3D(0, 0, 0)
             lastpoint = New Point3D
@@ -1617,10 +1617,10 @@ Class GCode
                 End If
             End While
             pbStatusBar.Value = pbStatusBar.Maximum
-            tbStatusText.AppendText("OK" & vbCrLf)
+            tbStatusText.Invoke(Sub() tbStatusText.AppendText("OK" & vbCrLf))
             ReaderIsReady = True
-            ' This runs on the loader thread, not the thread that called LoadFile.
-            If FinishProc IsNot Nothing Then FinishProc.Invoke()
+            ' The finish callback runs on the window's thread, like the status lines above.
+            If FinishProc IsNot Nothing Then tbStatusText.Invoke(FinishProc)
         End Sub
 
     End Class
