@@ -302,6 +302,7 @@ Public Class UCCNCplugin
     Private Function CheckUCCNCVersion() As Boolean
         Try
             Dim ver As Double = GetUCCNCVersion()
+            UCCNCVersion = ver
             DebugInfo("Running on UCCNC version " + ver.ToString())
             ' Versions are compared as Doubles: 1.2115 disables the plugin and 1.2116 passes. A
             ' version of 0 from a failed read also disables it.
