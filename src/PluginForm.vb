@@ -357,7 +357,7 @@ Partial Class PluginForm
                 End If
             Next
             btnRoot.Enabled = True
-            btnRoot.Text = Strings.Left(sFolder, 3).ToUpper
+            btnRoot.Text = IO.Path.GetPathRoot(sFolder).ToUpper
         End If
 
         If lbFileSelect.SelectedIndex = -1 Then
@@ -379,10 +379,10 @@ Partial Class PluginForm
         If (lbFileSelect.SelectedIndex > -1) Then
             If (bSelectDrive) Then
                 sName = lbFileSelect.SelectedItem.ToString
-                ' Drive rows look like "[C:\  Label]" padded with spaces. Dropping the first 6
-                ' characters ("[", "C:\", two spaces), trimming and removing the final "]" leaves
-                ' the label. "<n/a>" means the label could not be read.
-                sName = sName.Substring(6).Trim
+                ' Drive rows look like "[C:\  Label]" padded with spaces. Dropping "[", the drive
+                ' name and two spaces, trimming and removing the final "]" leaves the label.
+                ' "<n/a>" means the label could not be read.
+                sName = sName.Substring(cDrives(lbFileSelect.SelectedIndex).Name.Length + 3).Trim
                 sName = Strings.Left(sName, sName.Length - 1)
                 If Not (sName = "<n/a>") Then
                     ' Drive rows are added in cDrives order with no header row, so the list index
@@ -407,7 +407,7 @@ Partial Class PluginForm
                         ' list. Example: going up from C:\cnc\parts to C:\cnc with parts at
                         ' cFolders(2) selects list index 3, because C:\cnc has a "[..]" row.
                         If (sTmp = sFullName) Then
-                            If (Strings.Right(sFolder, 1) = "\") Then
+                            If (Strings.Right(sFolder, 1) = IO.Path.DirectorySeparatorChar) Then
                                 lbFileSelect.SelectedIndex = iPos
                             Else
                                 lbFileSelect.SelectedIndex = iPos + 1
@@ -419,7 +419,7 @@ Partial Class PluginForm
                     iTmp = lbFileSelect.SelectedIndex
                     ' In a non-root folder, row 0 is "[..]", so the folder index is the list index
                     ' minus 1.
-                    If Not (Strings.Right(sFolder, 1) = "\") Then
+                    If Not (Strings.Right(sFolder, 1) = IO.Path.DirectorySeparatorChar) Then
                         'Not root folder
                         iTmp = iTmp - 1
                     End If
@@ -427,7 +427,7 @@ Partial Class PluginForm
                     UpdateFiles()
                 Else
                     iTmp = lbFileSelect.SelectedIndex
-                    If Not (Strings.Right(sFolder, 1) = "\") Then
+                    If Not (Strings.Right(sFolder, 1) = IO.Path.DirectorySeparatorChar) Then
                         'Not root folder
                         iTmp = iTmp - 1
                     End If
@@ -507,9 +507,8 @@ Partial Class PluginForm
     '''     Root button pressed: update lists
     ''' </summary>
     Private Sub btnRoot_Click(sender As Object, e As EventArgs) Handles btnRoot.Click
-        ' The first three characters are taken as the drive root, for example "C:\". This presumes
-        ' sFolder starts with a drive letter.
-        sFolder = Strings.Left(sFolder, 3)
+        ' The root of the current folder, for example "C:\".
+        sFolder = IO.Path.GetPathRoot(sFolder)
         UpdateFiles()
         lbFileSelect.Focus()
     End Sub
@@ -537,7 +536,7 @@ Partial Class PluginForm
             If (lbFileSelect.SelectedIndex > -1) Then
                 If Not (Strings.Left(lbFileSelect.SelectedItem, 1) = "[") Then
                     iTmp = lbFileSelect.SelectedIndex
-                    If Not (Strings.Right(sFolder, 1) = "\") Then
+                    If Not (Strings.Right(sFolder, 1) = IO.Path.DirectorySeparatorChar) Then
                         'Not root folder
                         iTmp = iTmp - 1
                     End If
