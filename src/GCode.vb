@@ -944,7 +944,7 @@ Class GCode
                         For Each c In cmd.Command
                             ' Substring test against the list. It only works for the padded G0x
                             ' forms, and the last Group1 code on a line wins.
-                            If InStr("G00,G01,G02,G03,G33,G33.1,G33.2,G38.2,G73,G76,G80,G81,G82,G83,G84,G85,G86,G87,G88,G89,G52,G92", c) <> 0 Then
+                            If InStr("G00,G01,G02,G03,G31,G33,G33.1,G33.2,G38.2,G73,G76,G80,G81,G82,G83,G84,G85,G86,G87,G88,G89,G52,G92", c) <> 0 Then
                                 t = c
                             End If
                         Next
