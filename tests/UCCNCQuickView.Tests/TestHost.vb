@@ -92,6 +92,46 @@ Module TestHost
     End Sub
 
     ''' <summary>
+    ''' Does what opens a message window, and gives its text once it is up, closing it.
+    ''' </summary>
+    Function Message(ByVal open As Action) As String
+        Dim text As String = Nothing
+        Dim closed As Boolean = False
+        ' Asks the window to close until it has: a request made while it is still opening is lost.
+        Dim watcher As New Thread(
+            Sub()
+                While Not closed
+                    Thread.Sleep(200)
+                    Try
+                        For Each window In Application.OpenForms.OfType(Of MsgWindow).Where(Function(w) w.Visible).ToList
+                            window.BeginInvoke(Sub()
+                                                   text = window.TextBox1.Text
+                                                   window.Close()
+                                               End Sub)
+                        Next
+                    Catch ex As InvalidOperationException
+                    End Try
+                End While
+            End Sub)
+        watcher.Start()
+        open()
+        closed = True
+        watcher.Join()
+        Return text
+    End Function
+
+    ''' <summary>
+    ''' Raises a control's event as the user's mouse or keyboard does, through its On... method.
+    ''' </summary>
+    Sub Raise(ByVal control As Control, ByVal method As String, ByVal args As EventArgs)
+        control.GetType.GetMethod(method, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(control, {args})
+    End Sub
+
+    Function PrivateField(ByVal target As Object, ByVal name As String) As Object
+        Return target.GetType.GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(target)
+    End Function
+
+    ''' <summary>
     ''' Loads G-code text through the reader as the window does and waits for it to finish.
     ''' </summary>
     Function Load(ByVal code As String, Optional ByRef view As Collection = Nothing, Optional ByVal startup() As Double = Nothing) As GCode.GCodeLoader
