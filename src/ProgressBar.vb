@@ -13,6 +13,8 @@ Public Class ProgressBar
             Return dCurrent
         End Get
         Set(ByVal value As Double)
+            ' The loader sets the value from its own thread; the label is changed on the window's.
+            If Me.InvokeRequired Then Me.Invoke(Sub() Me.Value = value) : Return
             ' Value is clamped to [0, Maximum].
             If value < 0 Then
                 value = 0
