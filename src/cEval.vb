@@ -46,9 +46,15 @@ Friend Class cEval
         ReDim MemDefined(UBound(memory))
     End Sub
 
+    ''' <summary>
+    ''' Every cell 0 and undefined, and the compatibility flags set again: the reader ANDs them
+    ''' after words that are not evaluated, so a new file must not take them from the last one.
+    ''' </summary>
     Public Sub Reset()
         Array.Clear(Memory, 0, Memory.Length)
         Array.Clear(MemDefined, 0, MemDefined.Length)
+        UCCNCCompatible = True
+        UCCNCWordCompatible = True
     End Sub
 
     ''' <summary>

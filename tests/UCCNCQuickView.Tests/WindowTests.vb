@@ -108,14 +108,17 @@ Public Class WindowTests
     Public Sub Compatibility_light_shows_whether_the_host_runs_the_file()
         Dim folder = NewFolder()
         WriteFile(folder, "plain.nc", "G0 X1 Y1|G1 X2")
-        WriteFile(folder, "inch.nc", "G20|G0 X1 Y1")
+        WriteFile(folder, "calc.nc", "G0 X1 Y1|#1=1+1")
         Dim plugin = StartPlugin(NewHost(), folder)
         WithWindow(Sub() plugin.Showup_event(),
                    Sub(form)
                        Preview(form, Row(form, "plain "))
                        Assert.Equal(Color.Lime, form.pbUCCompat.BackColor)
-                       Preview(form, Row(form, "inch "))
+                       Preview(form, Row(form, "calc "))
                        Assert.Equal(Color.Red, form.pbUCCompat.BackColor)
+                       ' The light is the next file's own, whatever the last file ended with.
+                       Preview(form, Row(form, "plain "))
+                       Assert.Equal(Color.Lime, form.pbUCCompat.BackColor)
                    End Sub)
     End Sub
 
