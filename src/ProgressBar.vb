@@ -44,6 +44,8 @@ Public Class ProgressBar
             Return dMax
         End Get
         Set(ByVal value As Double)
+            ' The loader sets the maximum from its own thread; the bar is repainted on the window's.
+            If Me.InvokeRequired Then Me.Invoke(Sub() Me.Maximum = value) : Return
             ' Zero or negative becomes 1, so the divisions by dMax never divide by zero.
             If value <= 0 Then value = 1
             dMax = value
