@@ -399,7 +399,14 @@ Class GCode
             tbStatusText.Clear()
             tbStatusText.AppendText("Reading file ... ")
             ' The file is read on the calling thread, and only the parsing runs on the new thread.
-            aCodeFile = IO.File.ReadAllLines(sFileName)
+            ' A file that cannot be read leaves the reader ready for the next one.
+            Try
+                aCodeFile = IO.File.ReadAllLines(sFileName)
+            Catch ex As Exception
+                tbStatusText.AppendText(ex.Message & vbCrLf)
+                ReaderIsReady = True
+                Exit Sub
+            End Try
             tbStatusText.AppendText("OK" & vbCrLf)
             Dim loader As New Thread(AddressOf ProcessFile)
             loader.Start()
@@ -784,10 +791,11 @@ Class GCode
                     End Select
                     oregex = oregex.NextMatch()
                 End While
-                ' Progress and UI events are handled only every 100 lines.
+                ' Progress and UI events are handled only every 100 lines. DoEvents pumps the calling
+                ' thread's messages, so only the window's thread runs it, never the loader.
                 If ln Mod 100 = 0 Then
                     pbStatusBar.Value = ln - 1
-                    Application.DoEvents()
+                    If Not pbStatusBar.InvokeRequired Then Application.DoEvents()
                 End If
                 If AbortReader Then
                     ResetReader()
@@ -796,8 +804,9 @@ Class GCode
                 End If
             Next
             tbStatusText.Invoke(Sub() tbStatusText.AppendText("OK" & vbCrLf))
-            ' If any step has written "Err!" into the status text, the whole log is shown.
-            If InStr(tbStatusText.Text, "Err!") <> 0 Then MsgBox(tbStatusText.Text)
+            ' If any step has written "Err!" into the status text, the whole log is shown, on the
+            ' window's thread.
+            tbStatusText.Invoke(Sub() If InStr(tbStatusText.Text, "Err!") <> 0 Then MsgBox(tbStatusText.Text))
 
 
             tbStatusText.Invoke(Sub() tbStatusText.AppendText("Generating path ... "))
@@ -841,10 +850,11 @@ Class GCode
             For Each t In cmds
                 Select Case t
                     Case "G0", "G00"
-                        nGroup1 = t
+                        ' Kept in the padded form that the motion cases compare against.
+                        nGroup1 = "G00"
                         lastmotion = nGroup1
                     Case "G1", "G01"
-                        nGroup1 = t
+                        nGroup1 = "G01"
                         lastmotion = nGroup1
 
                     Case "G17"
@@ -929,7 +939,7 @@ Class GCode
                     cDebug.Add(New CDebugElement(debug), debug.DebugPC.ToString)
                     If ln Mod 100 = 0 Then
                         pbStatusBar.Value = ln - 1
-                        Application.DoEvents()
+                        If Not pbStatusBar.InvokeRequired Then Application.DoEvents()
                     End If
                     PC += 1
 
@@ -1207,7 +1217,9 @@ Class GCode
                                         ' turns off the tapers.
                                         If cmd.ParL <> Int(cmd.ParL) Then cWarning.Add(New TDebugMessage() With {.Code = eWarning.General, .PC = PC, .Str1 = t & ": L must be integer"}) : cmd.ParL = 0
                                     End If
-                                    If cmd.IJK.X < 0 Then
+                                    ' Passes are drawn only with a positive depth step J and a
+                                    ' depth K: J of 0 or less never reaches K.
+                                    If cmd.IJK.X < 0 And cmd.IJK.Y > 0 And cmd.IJK.Z.HasValue Then
                                         startx = llastpoint.X
                                         cutstep = cmd.IJK.Y
                                         threaddepth = cmd.IJK.Z
@@ -1606,7 +1618,7 @@ Class GCode
                     End If
                     If ln Mod 100 = 0 Then
                         pbStatusBar.Value = ln - 1
-                        Application.DoEvents()
+                        If Not pbStatusBar.InvokeRequired Then Application.DoEvents()
                     End If
                     If AbortReader Then
                         ResetReader()

@@ -387,12 +387,13 @@ Friend Class Point3D
     Public Overrides Function Equals(other As Object) As Boolean
 
         If other Is Nothing Then Return False
-        If other Is Me Then Return False
+        If other Is Me Then Return True
         If Not (TypeOf (other) Is Point3D) Then Return False
 
         Dim point As Point3D = CType(other, Point3D)
 
-        Return _dX = point.X And _dY = point.Y And _dZ = point.Z
+        ' Nullable Equals: two unset axes are equal, an unset and a set one are not.
+        Return _dX.Equals(point.X) And _dY.Equals(point.Y) And _dZ.Equals(point.Z)
 
     End Function
 #End Region

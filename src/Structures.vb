@@ -89,14 +89,14 @@ Class Point3DCNC
             Return False
         End If
         If (obj Is Me) Then
-            Return False
+            Return True
         End If
         If (Me.GetType() IsNot obj.GetType()) Then
             Return False
         End If
 
         Dim p As Point3DCNC = DirectCast(obj, Point3DCNC)
-        Return (_dX = p.X) And (_dY = p.Y) And (_sZ.Equals(p.Z))
+        Return (_dX.Equals(p.X)) And (_dY.Equals(p.Y)) And (_sZ.Equals(p.Z))
     End Function
     ''' <summary>
     ''' Orders by Y first, and X only breaks ties in Y, so points sort row by row; both axes use

@@ -59,6 +59,24 @@ Public Class ReaderTests
     End Sub
 
     <Fact>
+    Public Sub A_file_that_cannot_be_read_leaves_the_reader_ready()
+        Dim status As New TextBox
+        Dim code As New GCode.GCodeLoader(New Collection, status, New UCCNC_QuickView.ProgressBar)
+        code.LoadFile(IO.Path.Combine(NewFolder(), "missing.nc"))
+        Assert.True(code.IsReady)
+        Assert.StartsWith("Reading file ... Could not find", status.Text)
+    End Sub
+
+    <Fact>
+    Public Sub Points_are_equal_to_themselves_and_by_their_set_axes()
+        Dim point As New Point3D With {.X = 1}
+        Assert.True(point.Equals(point) And point.Equals(New Point3D(point)))
+        Assert.False(point.Equals(New Point3D(1, 0, 0)))
+        Dim cnc As New Point3DCNC(1, Nothing, "Z")
+        Assert.True(cnc.Equals(cnc) And cnc.Equals(New Point3DCNC(cnc)))
+    End Sub
+
+    <Fact>
     Public Sub Motion_words_draw_the_path()
         Dim view As Collection = Nothing
         Load("G0 X0 Y0 Z5|G1 Z-1 F100|G91 G1 X10 Y5|G90 G31 Z-10|M3 M10 G1 X20|M11 G0 X0", view)
@@ -76,6 +94,9 @@ Public Class ReaderTests
         Assert.Equal("0 33 3301 3301 0 1 76 0 0 1 76 0 0 1 76 0", Kinds(view))
         Assert.Equal({"10.000,0.000,-15.000", "10.000,0.000,-10.000"}, path.GetRange(2, 2))
         Assert.Equal({"8.600,0.000,-10.000", "8.200,0.000,-10.000", "8.000,0.000,-10.000"}, {path(6), path(10), path(14)})
+        ' Without a positive depth step J there are no passes.
+        Load("G0 X10 Z2|G76 P1 Z-10 I-1 J0 K1|G76 P1 Z-10 I-1 K1", view)
+        Assert.Equal("0", Kinds(view))
     End Sub
 
     ''' <summary>
