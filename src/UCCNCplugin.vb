@@ -288,10 +288,10 @@ Public Class UCCNCplugin
         Try
             Dim value As Double
             ' Takes the text of field 902 from character 19 on (Mid is 1-based) and parses it with
-            ' the current culture. A failed parse leaves 0.
+            ' a dot as the decimal point, whatever the culture. A failed parse leaves 0.
             Dim str As String = Trim(UC.Getfield(True, 902))
             str = Mid(str, 19)
-            Double.TryParse(str, value)
+            Double.TryParse(str, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, value)
             Return value
         Catch ex As Exception
             DebugInfo(ex.Message)

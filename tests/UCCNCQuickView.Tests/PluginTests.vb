@@ -30,6 +30,14 @@ Public Class PluginTests
             plugin.Shutdown_event()
             Assert.Empty(UC.Requests)
         Next
+        ' A culture with a decimal comma reads the version the same way.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.False(StartPlugin(NewHost("[Fields]", "902=Host stand-in ver 1.2115"), NewFolder()).Informplugin_event(Nothing))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>
