@@ -290,13 +290,20 @@ Partial Class PluginForm
             btnRoot.Enabled = False
             btnRoot.Text = ""
         Else
-            If (cbFileTypes.SelectedIndex = 0) Then
-                ' Only the top level is listed. The G-code filter covers .tap, .nc, .ngc and .txt.
-                cFiles = My.Computer.FileSystem.GetFiles(sFolder, FileIO.SearchOption.SearchTopLevelOnly, "*.tap", "*.nc", "*.ngc", "*.txt")
-            Else
-                cFiles = My.Computer.FileSystem.GetFiles(sFolder, FileIO.SearchOption.SearchTopLevelOnly, "*.*")
-            End If
-            cFolders = My.Computer.FileSystem.GetDirectories(sFolder, FileIO.SearchOption.SearchTopLevelOnly, "*.*")
+            Try
+                If (cbFileTypes.SelectedIndex = 0) Then
+                    ' Only the top level is listed. The G-code filter covers .tap, .nc, .ngc and .txt.
+                    cFiles = My.Computer.FileSystem.GetFiles(sFolder, FileIO.SearchOption.SearchTopLevelOnly, "*.tap", "*.nc", "*.ngc", "*.txt")
+                Else
+                    cFiles = My.Computer.FileSystem.GetFiles(sFolder, FileIO.SearchOption.SearchTopLevelOnly, "*.*")
+                End If
+                cFolders = My.Computer.FileSystem.GetDirectories(sFolder, FileIO.SearchOption.SearchTopLevelOnly, "*.*")
+            Catch ex As UnauthorizedAccessException
+                ' A folder that may not be read is listed as empty, with "[..]" to leave it.
+                tbStatusBox.AppendText(ex.Message & Environment.NewLine)
+                cFiles = New List(Of String)().AsReadOnly
+                cFolders = cFiles
+            End Try
 
             ' Used as the root test: a length of 3 or less, such as "C:\", means there is no
             ' parent and no "[..]" row.
@@ -1209,7 +1216,7 @@ Partial Class PluginForm
             r3dNullContainer.Add(r3dContainer.X2, r3dContainer.Y2, r3dContainer.Z2)
             ' Including the origin makes the axis lines from program zero reach past the box even
             ' when zero lies outside the path.
-            r3dNullContainer.Add(0, 0, 0)
+            r3dNullContainer.Add(-p3dViewOffset.dX, -p3dViewOffset.dY, -p3dViewOffset.dZ)
         End If
         IsViewCalculated = True
     End Sub
@@ -1835,6 +1842,9 @@ Partial Class PluginForm
         Dim thTmp As Threading.Thread
         Dim orig As Integer
         Dim iCount As Integer
+        ' LatheMode belongs to the opened file only once its preview has finished: no preview is
+        ' pending on the timer, and LoadFinished has enabled the view again.
+        Dim bLatheKnown As Boolean = Not tmrViewTimer.Enabled And glcPathView.Enabled
 
         'Load file & close QuickView
         orig = Convert.ToInt32(UC.Readkey("DASH", "LatheModeLED", "-1"))
@@ -1860,13 +1870,13 @@ Partial Class PluginForm
             Application.DoEvents()
             iCount = iCount - 1
         End While
-        ' -1 means no LED number is configured, so the LED is left alone. Otherwise that LED is
-        ' set to match the detected lathe mode.
-        If (orig <> -1) Then
+        ' -1 means no LED number is configured, so the LED is left alone, as it is when the lathe
+        ' mode of the file is not known yet. Otherwise that LED is set to match the detected mode.
+        If (orig <> -1) And bLatheKnown Then
             UC.SetLED(LatheMode, orig)
         End If
 
-        If LatheMode Then
+        If LatheMode And bLatheKnown Then
             ' The button number depends on the controller version. Both are passed as given.
             If PluginMain.UCCNCVersion < 1.2116 Then
                 UC.Callbutton(141)

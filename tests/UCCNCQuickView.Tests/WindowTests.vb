@@ -64,6 +64,11 @@ Public Class WindowTests
                        Assert.Equal("Select drive", form.lFolder.Text)
                        Open(form, "[/ ")
                        Assert.Equal("/", form.lFolder.Text)
+                       ' A folder that may not be read opens empty.
+                       Open(form, "[proc]")
+                       Open(form, "[1]")
+                       Open(form, "[map_files]")
+                       Assert.Equal("/proc/1/map_files", form.lFolder.Text)
                    End Sub)
     End Sub
 
@@ -72,6 +77,7 @@ Public Class WindowTests
         Dim folder = NewFolder()
         IO.Directory.CreateDirectory(IO.Path.Combine(folder, "sub"))
         Dim file = WriteFile(folder, "a.nc", "G0 X0 Y0 Z5|G1 Z-1 F100|G1 X30 Y20")
+        WriteFile(folder, "b.nc", "X10 Y5|X20")
         Dim plugin = StartPlugin(NewHost(), folder)
         WithWindow(Sub() plugin.Showup_event(),
                    Sub(form)
@@ -82,6 +88,9 @@ Public Class WindowTests
                                      form.lMinZ.Text.Trim, form.lSizeZ.Text.Trim, form.lMinA.Text.Trim, form.lSizeC.Text.Trim})
                        Assert.EndsWith("Generating path ... OK" & vbCrLf, form.tbStatusBox.Text)
                        Assert.True(form.glcPathView.Enabled)
+                       ' Axis words alone repeat the host's active modal motion.
+                       Preview(form, Row(form, "b "))
+                       Assert.Equal({"10.0000", "20.0000"}, {form.lMinX.Text.Trim, form.lMaxX.Text.Trim})
                        form.lbFileSelect.SelectedIndex = Row(form, "[sub]")
                        Pump(Function() form.Text = "QuickView")
                        Assert.Equal("n/a", form.lMaxX.Text.Trim)
@@ -268,6 +277,16 @@ Public Class WindowTests
                    End Sub)
         Assert.Superset({"Loadfile " & mill, "SetLED 300=False"}.ToHashSet, UC.Requests.ToHashSet)
         Assert.DoesNotContain(UC.Requests, Function(r) r.StartsWith("Callbutton"))
+        UC.Requests.Clear()
+        ' A file opened before its preview has finished leaves the lathe LED and button alone.
+        WithWindow(Sub() plugin.Showup_event(),
+                   Sub(form)
+                       Preview(form, Row(form, "turn "))
+                       Open(form, "mill ")
+                       Pump(Function() UC.Requests.Contains("Disablejog False"))
+                   End Sub)
+        Assert.Contains("Loadfile " & mill, UC.Requests)
+        Assert.DoesNotContain(UC.Requests, Function(r) r.StartsWith("SetLED") Or r.StartsWith("Callbutton"))
         UC.Requests.Clear()
         WithWindow(Sub() plugin.Showup_event(), Sub(form) form.btnCancel.PerformClick())
         Assert.DoesNotContain(UC.Requests, Function(r) r.StartsWith("Loadfile"))
