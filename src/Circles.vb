@@ -39,7 +39,7 @@ Friend Class Circles
         Dim arcAngle = (segmentLength / arcDistance) * radians
         ' Subtracting steps in the same direction that AngleBetweenPoints measures.
         Dim angle = angleStart - arcAngle
-        Return IIf(angle < 0, (radians) + angle, IIf(angle >= radians, radians - angle, angle))
+        Return IIf(angle < 0, (radians) + angle, IIf(angle >= radians, angle - radians, angle))
     End Function
 
     Public Shared Function PointOnCirumference(centre As Point2D, startPoint As Point2D, endPoint As Point2D, segmentLength As Double) As Point2D

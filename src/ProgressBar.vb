@@ -49,6 +49,8 @@ Public Class ProgressBar
             ' Zero or negative becomes 1, so the divisions by dMax never divide by zero.
             If value <= 0 Then value = 1
             dMax = value
+            ' The value is clamped to the new maximum and its label updated.
+            Me.Value = dCurrent
             Me.Invalidate()
         End Set
     End Property
@@ -60,6 +62,8 @@ Public Class ProgressBar
         Set(ByVal value As Boolean)
             bShowPercent = value
             Me.Label1.Visible = bShowPercent
+            ' The label shows the current value again, not the one it had when it was hidden.
+            Me.Value = dCurrent
         End Set
     End Property
 
