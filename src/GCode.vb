@@ -493,7 +493,7 @@ Class GCode
                     match = match.NextMatch()
                 End While
             Catch ex As TimeoutException
-                tbStatusText.AppendText("Oops!" & vbCrLf)
+                tbStatusText.Invoke(Sub() tbStatusText.AppendText("Oops!" & vbCrLf))
             End Try
             For Each part In words
                 ' Spaces are removed from every word except comments, so "X 1 0" is evaluated as
