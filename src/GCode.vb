@@ -716,7 +716,7 @@ Class GCode
             Dim hascentre, isabsolute As Boolean
             Dim cmds() As String
             Dim circen As Point3D
-            Dim x1, zstep, x, y, m As Double
+            Dim stepangle, zstep, endangle, startangle, segments As Double
             Dim cmd As New CNCMovement
             Dim t As String
             Dim sr As List(Of Subroutine)
@@ -749,9 +749,9 @@ Class GCode
             Dim cannedxyz As Point3D
             Dim sub1 As Subroutine
             Dim c As String
-            Dim seg, startx, d, pp, cutstep, threaddepth As Double
+            Dim seg, startx, entrytaper, exittaper, cutstep, threaddepth As Double
             Dim newpoint2, newpoint As Point3D
-            Dim h, k As Double
+            Dim depth, zshift As Double
             Dim i As Integer
             Dim word As String
 
@@ -1068,31 +1068,31 @@ Class GCode
                                     ' is skipped completely: nothing is drawn and the position
                                     ' does not move.
                                     If circen.IsOK Then
-                                        y = Circles.AngleForPoint(plus1.ToPoint2D, circen.ToPoint2D)
-                                        x = Circles.AngleForPoint(tmp.ToPoint2D, circen.ToPoint2D)
+                                        startangle = Circles.AngleForPoint(plus1.ToPoint2D, circen.ToPoint2D)
+                                        endangle = Circles.AngleForPoint(tmp.ToPoint2D, circen.ToPoint2D)
                                         If t = "G02" Then
                                             ' For G02 the start angle is raised by 2π so the sweep
                                             ' runs clockwise (negative). For G03 the end angle is
                                             ' raised instead. Equal start and end angles therefore
                                             ' give a full circle.
-                                            If y <= x Then y += 2 * Math.PI
+                                            If startangle <= endangle Then startangle += 2 * Math.PI
                                         Else
-                                            If x <= y Then x += 2 * Math.PI
+                                            If endangle <= startangle Then endangle += 2 * Math.PI
                                         End If
                                         ' Segments scale with 64 per full turn, minimum 3. From
                                         ' angle 0 to π/2, G03 gives 16 segments of π/32 each,
                                         ' while G02 sweeps 3π/2 and gives 48.
-                                        m = System.Math.Max(System.Math.Round(System.Math.Abs(y - x) / (2 * Math.PI) * 64, 0), 3)
-                                        x1 = (x - y) / m 'Step angle
+                                        segments = System.Math.Max(System.Math.Round(System.Math.Abs(startangle - endangle) / (2 * Math.PI) * 64, 0), 3)
+                                        stepangle = (endangle - startangle) / segments 'Step angle
                                         ' The helix moves linearly along the plane normal, zstep
                                         ' per segment.
-                                        zstep = (plus1.Z - tmp.Z) / m
+                                        zstep = (plus1.Z - tmp.Z) / segments
 
                                         ' Only the intermediate points are computed here. The
                                         ' exact end point is appended after the loop, so the angle
                                         ' steps do not leave a rounding gap.
-                                        For seg = 1 To m - 1
-                                            plus2.SetTo(Circles.PointOnCirumference(plus1.ToPoint2D, circen.ToPoint2D, y + x1 * seg))
+                                        For seg = 1 To segments - 1
+                                            plus2.SetTo(Circles.PointOnCirumference(plus1.ToPoint2D, circen.ToPoint2D, startangle + stepangle * seg))
                                             plus2.Z = plus1.Z - zstep * seg
                                             cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 2, .Coord = New Point3D(plus2.GetFlippedTo(ActivePlane), minus1), .Laser = laser_is_fired})
                                             WAreaXYZ.AddSafe(plus2.GetFlippedTo(ActivePlane), minus1)
@@ -1225,71 +1225,71 @@ Class GCode
                                         threaddepth = cmd.IJK.Z
                                         newpoint = New Point3D(startx + cmd.IJK.X, 0, llastpoint.Z)
                                         newpoint2 = New Point3D(newpoint.X - threaddepth, 0, cmd.XYZ.Z)
-                                        h = 0.0
-                                        k = 0.0
-                                        d = 0.0
-                                        pp = 0.0
-                                        ' L selects the E taper: 1 adds it at the entry (d), 2 at
-                                        ' the exit (pp), 3 at both. Without both E and L there is
+                                        depth = 0.0
+                                        zshift = 0.0
+                                        entrytaper = 0.0
+                                        exittaper = 0.0
+                                        ' L selects the E taper: 1 adds it at the entry, 2 at
+                                        ' the exit, 3 at both. Without both E and L there is
                                         ' no taper.
                                         If cmd.HasE And cmd.HasL Then
                                             Select Case cmd.ParL
                                                 Case 1
-                                                    d = cmd.ParE
+                                                    entrytaper = cmd.ParE
                                                 Case 2
-                                                    pp = cmd.ParE
+                                                    exittaper = cmd.ParE
                                                 Case 3
-                                                    d = cmd.ParE
-                                                    pp = cmd.ParE
+                                                    entrytaper = cmd.ParE
+                                                    exittaper = cmd.ParE
                                             End Select
                                         End If
                                         tmp.SetTo(llastpoint)
-                                        ' Depth h grows by J per pass, and the pass that would
+                                        ' The depth grows by J per pass, and the pass that would
                                         ' pass K is clamped to K. With K=1 and J=0.4, passes cut
                                         ' at 0.4, 0.8 and 1.0.
-                                        While newpoint.X - h > newpoint2.X
-                                            h += cutstep
-                                            If newpoint.X - h < newpoint2.X Then h = threaddepth
-                                            If d = 0 Then
-                                                tmp.X = newpoint.X - h
+                                        While newpoint.X - depth > newpoint2.X
+                                            depth += cutstep
+                                            If newpoint.X - depth < newpoint2.X Then depth = threaddepth
+                                            If entrytaper = 0 Then
+                                                tmp.X = newpoint.X - depth
                                             Else
-                                                tmp.X = newpoint.X - h + threaddepth
+                                                tmp.X = newpoint.X - depth + threaddepth
                                             End If
                                             cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 1, .Coord = New Point3D(tmp, minus1)})
                                             WAreaXYZ.AddSafe(tmp, minus1)
-                                            If d <> 0 Then
-                                                tmp.X = newpoint.X - h
-                                                tmp.Z = newpoint.Z - d - k
+                                            If entrytaper <> 0 Then
+                                                tmp.X = newpoint.X - depth
+                                                tmp.Z = newpoint.Z - entrytaper - zshift
                                                 cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 76, .Coord = New Point3D(tmp, minus1)})
                                                 WAreaXYZ.AddSafe(tmp, minus1)
                                             End If
-                                            If pp = 0 Then
-                                                tmp.Z = newpoint2.Z - k
+                                            If exittaper = 0 Then
+                                                tmp.Z = newpoint2.Z - zshift
                                             Else
-                                                tmp.Z = newpoint2.Z + pp - k
+                                                tmp.Z = newpoint2.Z + exittaper - zshift
                                             End If
                                             cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 76, .Coord = New Point3D(tmp, minus1)})
                                             WAreaXYZ.AddSafe(tmp, minus1)
-                                            If pp <> 0 Then
-                                                tmp.X = newpoint.X - h + threaddepth
-                                                tmp.Z = newpoint2.Z - k
+                                            If exittaper <> 0 Then
+                                                tmp.X = newpoint.X - depth + threaddepth
+                                                tmp.Z = newpoint2.Z - zshift
                                                 cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 76, .Coord = New Point3D(tmp, minus1)})
                                                 WAreaXYZ.AddSafe(tmp, minus1)
                                             End If
-                                            tmp.X = startx - h
+                                            tmp.X = startx - depth
                                             cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 0, .Coord = New Point3D(tmp, minus1)})
                                             WAreaXYZ.AddSafe(tmp, minus1)
-                                            If newpoint.X - h > newpoint2.X Then
+                                            If newpoint.X - depth > newpoint2.X Then
                                                 ' Q shifts each pass's Z start by tan(Q°) times the
-                                                ' depth. Q=30 at h=0.4 gives k≈0.23.
+                                                ' depth. Q=30 at depth 0.4 gives a shift of about 0.23.
                                                 If cmd.HasQ Then
-                                                    If h + cutstep > threaddepth Then
-                                                        k = Math.Tan(cmd.ParQ * Math.PI / 180.0) * (threaddepth - cutstep) 'ha majdem a lyuk aljan vagyunk, akkor csokentjuk a levetelt
+                                                    If depth + cutstep > threaddepth Then
+                                                        zshift = Math.Tan(cmd.ParQ * Math.PI / 180.0) * (threaddepth - cutstep) 'ha majdem a lyuk aljan vagyunk, akkor csokentjuk a levetelt
                                                     Else
-                                                        k = Math.Tan(cmd.ParQ * Math.PI / 180.0) * h
+                                                        zshift = Math.Tan(cmd.ParQ * Math.PI / 180.0) * depth
                                                     End If
                                                 End If
-                                                tmp.Z = newpoint.Z - k
+                                                tmp.Z = newpoint.Z - zshift
                                                 cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 0, .Coord = New Point3D(tmp, minus1)})
                                                 WAreaXYZ.AddSafe(tmp, minus1)
                                             End If

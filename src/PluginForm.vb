@@ -689,7 +689,7 @@ Partial Class PluginForm
         Dim ZCurr As Double
         Dim ptPoint As Point3D
         Dim ptPrevious As Point3D
-        Dim bTrace As Boolean
+        Dim bLaser As Boolean
         Dim bTracePre As Boolean
         Dim cColor00Acc As Color
         Dim cColor01Acc As Color
@@ -852,7 +852,7 @@ Partial Class PluginForm
             ZCurr = 0
             ptPrevious = New Point3D()
             bTracePre = False
-            bTrace = False
+            bLaser = False
             cColor00Acc = cColor00
             cColor01Acc = cColor01
             cColor02Acc = cColor02
@@ -945,7 +945,7 @@ Partial Class PluginForm
                             End If
                             ' The laser flag only switches the colours used for G0, G1 and G2. The
                             ' other codes keep their fixed colours.
-                            If (ptCurr.Laser <> bTrace) Then
+                            If (ptCurr.Laser <> bLaser) Then
                                 'Force beginning & end points
                                 If (ptCurr.Laser) Then
                                     cColor00Acc = cColor00L
@@ -956,7 +956,7 @@ Partial Class PluginForm
                                     cColor01Acc = cColor01
                                     cColor02Acc = cColor02
                                 End If
-                                bTrace = ptCurr.Laser
+                                bLaser = ptCurr.Laser
                             End If
                             Select Case ptCurr.GCode
                                 ' Rapids (and G52) are drawn as a separate dashed Lines pair from
@@ -1093,7 +1093,7 @@ Partial Class PluginForm
     Private Sub CalculateView()
         Dim ptCoord As New Point2D
         Dim ptCoord3D As New Point3D
-        Dim dItemWithRatio As Double
+        Dim dItemWidthRatio As Double
         Dim dItemHeightRatio As Double
         Dim dItem As Double
         Dim dThickRatio As Double
@@ -1128,7 +1128,7 @@ Partial Class PluginForm
         End If
 
         If r2dArea.IsOK Then
-            dItemWithRatio = glcPathView.Width / glcPathView.Height
+            dItemWidthRatio = glcPathView.Width / glcPathView.Height
             dItemHeightRatio = r2dArea.W / r2dArea.H
             dItem = 0
             dTmp = 0
@@ -1148,17 +1148,17 @@ Partial Class PluginForm
 
             ' Pads the area to the control's aspect ratio. Example: area 200 × 50 in a 448 × 631
             ' control (ratio 0.71) needs height 281.7, so 115.9 is added above and below.
-            If (dItemHeightRatio > dItemWithRatio) Then
+            If (dItemHeightRatio > dItemWidthRatio) Then
                 dThickRatio = 2
-                dTmp = (1 / dItemWithRatio) * r2dArea.W
+                dTmp = (1 / dItemWidthRatio) * r2dArea.W
                 dItem = (dTmp - r2dArea.H) / dThickRatio
                 'Add diff to y1 & y2
                 r2dArea.Add(r2dArea.Right, r2dArea.Top + dItem)
                 r2dArea.Add(r2dArea.Left, r2dArea.Bottom - dItem)
-            ElseIf (dItemHeightRatio < dItemWithRatio) Then
+            ElseIf (dItemHeightRatio < dItemWidthRatio) Then
                 dThickRatio = 2
 
-                dTmp = dItemWithRatio * r2dArea.H
+                dTmp = dItemWidthRatio * r2dArea.H
                 'Add diff to x1 & x2
                 dItem = (dTmp - r2dArea.W) / dThickRatio
                 r2dArea.Add(r2dArea.Left - dItem, r2dArea.Bottom)
@@ -1518,13 +1518,13 @@ Partial Class PluginForm
     ''' </summary>
     Private Sub AutoLatheModeCheck()
         Dim rMargin As New Rectangle3D
-        Dim bLaser As Boolean = False
+        Dim bLathe As Boolean = False
         Dim ptCenter As New Point3D(0, 0, 0)
 
         If (cView.Count > 0) Then
             For Each ptCurr As GCode.ViewElement In cView
                 rMargin.AddSafe(ptCurr.Coord)
-                bLaser = (bLaser Or (ptCurr.GCode = 33) Or (ptCurr.GCode = 76))
+                bLathe = (bLathe Or (ptCurr.GCode = 33) Or (ptCurr.GCode = 76))
             Next
         End If
 
@@ -1540,7 +1540,7 @@ Partial Class PluginForm
             ptCenter.Z = rMargin.D
         End If
 
-        If ((bLaser) Or ((ptCenter.X <> 0) And (ptCenter.Z <> 0) And (ptCenter.Y = 0))) Then
+        If ((bLathe) Or ((ptCenter.X <> 0) And (ptCenter.Z <> 0) And (ptCenter.Y = 0))) Then
             'Set view compas for lathe
             If (cView.Count > 0) Then
                 'Set view
@@ -1840,14 +1840,14 @@ Partial Class PluginForm
     ''' </summary>
     Private Sub DoOpenAndQuit(ByVal sFileName As String)
         Dim thTmp As Threading.Thread
-        Dim orig As Integer
+        Dim iLatheModeLED As Integer
         Dim iCount As Integer
         ' LatheMode belongs to the opened file only once its preview has finished: no preview is
         ' pending on the timer, and LoadFinished has enabled the view again.
         Dim bLatheKnown As Boolean = Not tmrViewTimer.Enabled And glcPathView.Enabled
 
         'Load file & close QuickView
-        orig = Convert.ToInt32(UC.Readkey("DASH", "LatheModeLED", "-1"))
+        iLatheModeLED = Convert.ToInt32(UC.Readkey("DASH", "LatheModeLED", "-1"))
 
         ' Stored so SelectorLoad can reselect this file the next time the window opens.
         My.Computer.Registry.SetValue(sBase, "LastOpenedFile", sFileName)
@@ -1872,8 +1872,8 @@ Partial Class PluginForm
         End While
         ' -1 means no LED number is configured, so the LED is left alone, as it is when the lathe
         ' mode of the file is not known yet. Otherwise that LED is set to match the detected mode.
-        If (orig <> -1) And bLatheKnown Then
-            UC.SetLED(LatheMode, orig)
+        If (iLatheModeLED <> -1) And bLatheKnown Then
+            UC.SetLED(LatheMode, iLatheModeLED)
         End If
 
         If LatheMode And bLatheKnown Then
@@ -1886,7 +1886,7 @@ Partial Class PluginForm
         End If
     End Sub
 
-    Private Sub TextBox1_DoubleClick(sender As Object, e As EventArgs) Handles tbStatusBox.DoubleClick
+    Private Sub tbStatusBox_DoubleClick(sender As Object, e As EventArgs) Handles tbStatusBox.DoubleClick
         Message("tbStatusBox", PluginMain.sStatus)
     End Sub
 

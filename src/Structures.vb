@@ -115,7 +115,7 @@ Class Point3DCNC
         ' plain comparison.
         Return IIf(Utils.IsBetween(Num1 + Tolerance, Num1 - Tolerance, Num2), 0, IIf(Num1 > Num2, 1, -1))
     End Function
-    Public Function ToPoint2d() As Point2D
+    Public Function ToPoint2D() As Point2D
         Return New Point2D(_dX, _dY)
     End Function
     Public Overrides Function ToString() As String
