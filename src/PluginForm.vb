@@ -1878,7 +1878,7 @@ Partial Class PluginForm
 
         If LatheMode And bLatheKnown Then
             ' The button number depends on the controller version. Both are passed as given.
-            If PluginMain.UCCNCVersion < 1.2116 Then
+            If PluginMain.UCCNCVersion < UCCNCplugin.MinimumVersion Then
                 UC.Callbutton(141)
             Else
                 UC.Callbutton(1015)
@@ -1911,13 +1911,13 @@ Partial Class PluginForm
                     s = " in line " & ptDebug.PC.ToString & ": " & Code(ptDebug.PC - 1)
                 End If
                 Select Case ptDebug.Code
-                    Case 0
+                    Case GCode.GCodeLoader.eWarning.General
                         AddWarning(ptDebug.Str1 & s)
-                    Case 1
+                    Case GCode.GCodeLoader.eWarning.MemUndef
                         AddWarning("Variable #" & ptDebug.Int1.ToString & " not initialized" & s)
-                    Case 2
+                    Case GCode.GCodeLoader.eWarning.WordUndef
                         AddWarning("Unknown word '" & ptDebug.Str1 & "'" & s)
-                    Case 3
+                    Case GCode.GCodeLoader.eWarning.NotSupported
                         AddWarning(ptDebug.Str1 & " not supported" & s)
                 End Select
             Next

@@ -10,7 +10,7 @@ Public Class UCCNCplugin
     Private PluginEnabled As Boolean = True
     Private FirstRun As Boolean = True
     Private MyForm As PluginForm
-    Private Const MinimumVersion As Double = 1.2116
+    Friend Const MinimumVersion As Double = 1.2116
     Friend UCCNCVersion As Double = 0
     Private _beta As Boolean = False
     Friend _pluginname As String = "QuickView"
