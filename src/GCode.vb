@@ -161,11 +161,7 @@ Class GCode
             Public Shared Function Find(ByRef slist As List(Of Subroutine), key As Integer) As Subroutine
                 For Each sr As Subroutine In slist
                     If sr.ONum = key Then
-
-                        Dim value As Subroutine = New Subroutine(sr)
-
-                        Return value
-
+                        Return New Subroutine(sr)
                     End If
                 Next
                 Return Nothing
@@ -846,7 +842,7 @@ Class GCode
             pbStatusBar.Maximum = UBound(aCodeFile)
             ' Parse modal groups
             ' Modal Group 1- Motion, default value is G0
-            cmds = ActiveModal.Split(CChar("|"))
+            cmds = ActiveModal.Split("|"c)
             For Each t In cmds
                 Select Case t
                     Case "G0", "G00"

@@ -51,10 +51,10 @@ Friend Class MsgWindow
         formlocation.Y = CInt(screen.Y + screen.Height / 2 - myform.Height / 2)
         myform.Location = formlocation
 
-        TextBox1.Font = New System.Drawing.Font(TextBox1.Font.Name, CType(TextBox1.Font.Size * multi, Single), TextBox1.Font.Style, TextBox1.Font.Unit)
+        TextBox1.Font = New System.Drawing.Font(TextBox1.Font.Name, TextBox1.Font.Size * multi, TextBox1.Font.Style, TextBox1.Font.Unit)
 
         btnClose.Size = New System.Drawing.Size(btnClose.Size.Width * multi, btnClose.Size.Height * multi)
-        btnClose.Font = New System.Drawing.Font(btnClose.Font.Name, CType(btnClose.Font.Size * multi, Single), btnClose.Font.Style, btnClose.Font.Unit)
+        btnClose.Font = New System.Drawing.Font(btnClose.Font.Name, btnClose.Font.Size * multi, btnClose.Font.Style, btnClose.Font.Unit)
 
     End Sub
 

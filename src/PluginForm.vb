@@ -713,10 +713,10 @@ Partial Class PluginForm
         ' Subtracting p3dViewOffset centres the visible area on 0, so dividing by the zoom below
         ' scales about the middle. Example: X from -50 to 150 with offset 50 gives -100 to 100. At
         ' 200% that becomes -50 to 50.
-        dXleft = CType(r2dArea.Left - ViewControl.DeltaX - p3dViewOffset.X, Double)
-        dXright = CType(r2dArea.Right - ViewControl.DeltaX - p3dViewOffset.X, Double)
-        dYleft = CType(r2dArea.Bottom - ViewControl.DeltaY - p3dViewOffset.Y, Double)
-        dYright = CType(r2dArea.Top - ViewControl.DeltaY - p3dViewOffset.Y, Double)
+        dXleft = r2dArea.Left - ViewControl.DeltaX - p3dViewOffset.X
+        dXright = r2dArea.Right - ViewControl.DeltaX - p3dViewOffset.X
+        dYleft = r2dArea.Bottom - ViewControl.DeltaY - p3dViewOffset.Y
+        dYright = r2dArea.Top - ViewControl.DeltaY - p3dViewOffset.Y
 
         ' A pan in progress is applied live but not committed to ViewControl until mouse up.
         If MouseControl.Move Then
@@ -748,8 +748,8 @@ Partial Class PluginForm
             GL.Rotate(RotateY + MouseControl.DeltaX, 0.0, -1.0, 0.0)
             GL.Rotate(RotateX + MouseControl.DeltaY, -1.0, 0.0, 0.0)
         Else
-            GL.Rotate(CSng(RotateY), 0, -1, 0)
-            GL.Rotate(CSng(RotateX), -1, 0, 0)
+            GL.Rotate(RotateY, 0, -1, 0)
+            GL.Rotate(RotateX, -1, 0, 0)
         End If
 
         If (r3dArea.IsOK And NeedContainer) Then
@@ -1222,7 +1222,7 @@ Partial Class PluginForm
     End Sub
 
     Private Sub ShowWorkArea()
-        Dim rArea As New Rectangle3D
+        Dim rArea As Rectangle3D
         Dim bX, bY, bZ, bA, bB, bC As Boolean
 
         bX = False
@@ -1596,8 +1596,8 @@ Partial Class PluginForm
             GL.Rotate(RotateY + MouseControl.DeltaX, 0.0, -1.0, 0.0)
             GL.Rotate(RotateX + MouseControl.DeltaY, -1.0, 0.0, 0.0)
         Else
-            GL.Rotate(CSng(RotateY), 0, -1, 0)
-            GL.Rotate(CSng(RotateX), -1, 0, 0)
+            GL.Rotate(RotateY, 0, -1, 0)
+            GL.Rotate(RotateX, -1, 0, 0)
         End If
 
         GL.LineWidth(2)

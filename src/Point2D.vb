@@ -185,7 +185,7 @@ Friend Class Point2D
         NumberFormatInfo.NumberGroupSizes = New Integer() {}
 
         If value Is Nothing Then Return "(null)"
-        Return IIf(value IsNot Nothing, value.Value.ToString("N", NumberFormatInfo), "(null)")
+        Return value.Value.ToString("N", NumberFormatInfo)
     End Function
 #End Region
 

@@ -346,10 +346,6 @@ Friend Class Point3D
     ''' </summary>
     Public Overloads Function ToString(ByVal format As String) As String
         Dim sReturn As String = ""
-        Dim NumberFormatInfo As System.Globalization.NumberFormatInfo = New System.Globalization.CultureInfo("en-US", False).NumberFormat
-        NumberFormatInfo.NumberDecimalDigits = _ToStringDecimals
-        NumberFormatInfo.NumberDecimalSeparator = "."
-        NumberFormatInfo.NumberGroupSizes = New Integer() {}
 
         Select Case format.ToUpper
             Case "X" : sReturn = d2s(_dX)
@@ -378,7 +374,7 @@ Friend Class Point3D
         NumberFormatInfo.NumberGroupSizes = New Integer() {}
 
         If value Is Nothing Then Return "(null)"
-        Return IIf(value IsNot Nothing, value.Value.ToString("N", NumberFormatInfo), "(null)")
+        Return value.Value.ToString("N", NumberFormatInfo)
     End Function
 
 #End Region

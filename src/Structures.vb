@@ -122,10 +122,6 @@ Class Point3DCNC
         Return ToString(_ToStringFormat)
     End Function
     Public Overloads Function ToString(format As String) As String
-        Dim nfi As System.Globalization.NumberFormatInfo = (New System.Globalization.CultureInfo("en-US", False)).NumberFormat
-        nfi.NumberDecimalDigits = _ToStringDecimals
-        nfi.NumberDecimalSeparator = "."
-        nfi.NumberGroupSizes = New Integer() {}
         Dim result As String = ""
         Select Case format.ToUpper
             Case "X"
@@ -166,7 +162,7 @@ Class Point3DCNC
         nfi.NumberDecimalSeparator = "."
         nfi.NumberGroupSizes = New Integer() {}
         If Not value.HasValue Then Return "(null)"
-        Return IIf(value.HasValue, value.Value.ToString("N", nfi), "(null)")
+        Return value.Value.ToString("N", nfi)
     End Function
 End Class
 Class Rectangle2D
