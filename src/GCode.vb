@@ -724,7 +724,7 @@ Class GCode
             Dim ijk As Point3D
             Dim ln As Integer
             Dim laser_is_on, spindle_dir, laser_is_fired As Boolean
-            Dim lastpoint, cannedpt, plus1, llastpoint As Point3D
+            Dim lastabc, cannedpt, startpoint, lastxyz As Point3D
             Dim m99subs As List(Of Subroutine)
             ' MDI Var's
             Dim msubs As New CNCMovement
@@ -732,11 +732,11 @@ Class GCode
             sr = New List(Of Subroutine)
             Dim lastline As Integer
             Dim oregex As Match
-            Dim tmp1, tmp, minus2, minus1 As Point3D
+            Dim tmp1, tmp, offsetabc, offsetxyz As Point3D
             Dim PC As Integer
             Dim ActivePlane As Point3D.Plane
             Dim PlaneName As String
-            Dim plus2 As Point3D
+            Dim drawpoint As Point3D
             Dim s, cmdstr As String
             Dim sr1 As Subroutine
             Dim opstack As New IntStack
@@ -807,18 +807,18 @@ Class GCode
 
             tbStatusText.Invoke(Sub() tbStatusText.AppendText("Generating path ... "))
             'Part 2: Now generate the Path
-            llastpoint = New Point3D(0, 0, 0)
-            lastpoint = New Point3D
+            lastxyz = New Point3D(0, 0, 0)
+            lastabc = New Point3D
             tmp = New Point3D
             tmp1 = New Point3D
-            plus1 = New Point3D
-            plus2 = New Point3D
+            startpoint = New Point3D
+            drawpoint = New Point3D
             g52offset = New Point3D(0, 0, 0)
             g92offset = New Point3D(0, 0, 0)
-            minus1 = New Point3D(0, 0, 0)
+            offsetxyz = New Point3D(0, 0, 0)
             g52offsetABC = New Point3D(0, 0, 0)
             g92offsetABC = New Point3D(0, 0, 0)
-            minus2 = New Point3D(0, 0, 0)
+            offsetabc = New Point3D(0, 0, 0)
             target = New Point3D
             cannedpt = New Point3D
             keep_retract = True
@@ -983,78 +983,78 @@ Class GCode
                             ' The offsets are rebuilt from G52 and G92 before each word, so an
                             ' offset change earlier on the same line already shifts the following
                             ' words.
-                            minus1 = New Point3D(g52offset, g92offset)
-                            minus2 = New Point3D(g52offsetABC, g92offsetABC)
+                            offsetxyz = New Point3D(g52offset, g92offset)
+                            offsetabc = New Point3D(g52offsetABC, g92offsetABC)
                             Select Case t
                                 Case "F"
                                     debug.Feed = "F" & cmd.ParF.ToString
                                 Case "G00"
-                                    tmp.SetTo(llastpoint)
+                                    tmp.SetTo(lastxyz)
                                     If isabsolute Then
                                         tmp.Update(cmd.XYZ)
                                     Else
                                         tmp.Add(cmd.XYZ)
                                     End If
-                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 0, .Coord = New Point3D(tmp, minus1), .Laser = laser_is_fired})
-                                    WAreaXYZ.AddSafe(tmp, minus1)
-                                    llastpoint.Update(tmp)
-                                    tmp1.SetTo(lastpoint)
+                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 0, .Coord = New Point3D(tmp, offsetxyz), .Laser = laser_is_fired})
+                                    WAreaXYZ.AddSafe(tmp, offsetxyz)
+                                    lastxyz.Update(tmp)
+                                    tmp1.SetTo(lastabc)
                                     If isabsolute Then
                                         tmp1.Update(cmd.ABC)
                                     Else
                                         tmp1.Add(cmd.ABC)
                                     End If
-                                    WAreaABC.AddSafe(tmp1, minus2)
-                                    lastpoint.Update(tmp1)
+                                    WAreaABC.AddSafe(tmp1, offsetabc)
+                                    lastabc.Update(tmp1)
                                     nGroup1 = t
                                     lastmotion = nGroup1
                                 Case "G01"
-                                    tmp.SetTo(llastpoint)
+                                    tmp.SetTo(lastxyz)
                                     If isabsolute Then
                                         tmp.Update(cmd.XYZ)
                                     Else
                                         tmp.Add(cmd.XYZ)
                                     End If
-                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 1, .Coord = New Point3D(tmp, minus1), .Laser = laser_is_fired})
-                                    WAreaXYZ.AddSafe(tmp, minus1)
-                                    llastpoint.Update(tmp)
-                                    tmp1.SetTo(lastpoint)
+                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 1, .Coord = New Point3D(tmp, offsetxyz), .Laser = laser_is_fired})
+                                    WAreaXYZ.AddSafe(tmp, offsetxyz)
+                                    lastxyz.Update(tmp)
+                                    tmp1.SetTo(lastabc)
                                     If isabsolute Then
                                         tmp1.Update(cmd.ABC)
                                     Else
                                         tmp1.Add(cmd.ABC)
                                     End If
-                                    WAreaABC.AddSafe(tmp1, minus2)
-                                    lastpoint.Update(tmp1)
+                                    WAreaABC.AddSafe(tmp1, offsetabc)
+                                    lastabc.Update(tmp1)
                                     nGroup1 = t
                                     lastmotion = nGroup1
                                 Case "G02", "G03"
-                                    tmp.SetTo(llastpoint)
+                                    tmp.SetTo(lastxyz)
                                     If isabsolute Then
                                         tmp.Update(cmd.XYZ)
                                     Else
                                         tmp.Add(cmd.XYZ)
                                     End If
-                                    plus1.SetTo(llastpoint)
+                                    startpoint.SetTo(lastxyz)
                                     ijk = New Point3D(cmd.IJK, cmd.HasI, cmd.HasJ, cmd.HasK)
                                     ' Start, end and offsets are flipped into the active plane so
                                     ' the arc maths always works in X/Y, with the plane normal in
                                     ' Z.
-                                    plus1.FlipPlane(ActivePlane)
+                                    startpoint.FlipPlane(ActivePlane)
                                     tmp.FlipPlane(ActivePlane)
                                     ijk.FlipPlane(ActivePlane)
                                     If cmd.HasR Then
                                         'Calculate centre of radius
-                                        circen = New Point3D(plus1)
-                                        circen.Update(Circles.CentreFromRadius(plus1.ToPoint2D, tmp.ToPoint2D, t = "G02", cmd.ParR))
+                                        circen = New Point3D(startpoint)
+                                        circen.Update(Circles.CentreFromRadius(startpoint.ToPoint2D, tmp.ToPoint2D, t = "G02", cmd.ParR))
                                     Else
                                         If ijk.X.HasValue And ijk.Y.HasValue Then
                                             ' G90.1 makes I/J an absolute centre. Otherwise
                                             ' (G91.1) they are offsets from the start point.
                                             If hascentre Then
-                                                circen = New Point3D(ijk.X, ijk.Y, plus1.Z)
+                                                circen = New Point3D(ijk.X, ijk.Y, startpoint.Z)
                                             Else
-                                                circen = New Point3D(plus1.X + ijk.X, plus1.Y + ijk.Y, plus1.Z)
+                                                circen = New Point3D(startpoint.X + ijk.X, startpoint.Y + ijk.Y, startpoint.Z)
                                             End If
                                         Else
                                             circen = New Point3D()
@@ -1064,7 +1064,7 @@ Class GCode
                                     ' is skipped completely: nothing is drawn and the position
                                     ' does not move.
                                     If circen.IsOK Then
-                                        startangle = Circles.AngleForPoint(plus1.ToPoint2D, circen.ToPoint2D)
+                                        startangle = Circles.AngleForPoint(startpoint.ToPoint2D, circen.ToPoint2D)
                                         endangle = Circles.AngleForPoint(tmp.ToPoint2D, circen.ToPoint2D)
                                         If t = "G02" Then
                                             ' For G02 the start angle is raised by 2π so the sweep
@@ -1082,23 +1082,23 @@ Class GCode
                                         stepangle = (endangle - startangle) / segments 'Step angle
                                         ' The helix moves linearly along the plane normal, zstep
                                         ' per segment.
-                                        zstep = (plus1.Z - tmp.Z) / segments
+                                        zstep = (startpoint.Z - tmp.Z) / segments
 
                                         ' Only the intermediate points are computed here. The
                                         ' exact end point is appended after the loop, so the angle
                                         ' steps do not leave a rounding gap.
                                         For seg = 1 To segments - 1
-                                            plus2.SetTo(Circles.PointOnCirumference(plus1.ToPoint2D, circen.ToPoint2D, startangle + stepangle * seg))
-                                            plus2.Z = plus1.Z - zstep * seg
-                                            cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 2, .Coord = New Point3D(plus2.GetFlippedTo(ActivePlane), minus1), .Laser = laser_is_fired})
-                                            WAreaXYZ.AddSafe(plus2.GetFlippedTo(ActivePlane), minus1)
+                                            drawpoint.SetTo(Circles.PointOnCirumference(startpoint.ToPoint2D, circen.ToPoint2D, startangle + stepangle * seg))
+                                            drawpoint.Z = startpoint.Z - zstep * seg
+                                            cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 2, .Coord = New Point3D(drawpoint.GetFlippedTo(ActivePlane), offsetxyz), .Laser = laser_is_fired})
+                                            WAreaXYZ.AddSafe(drawpoint.GetFlippedTo(ActivePlane), offsetxyz)
                                         Next
                                         ' tmp was flipped into the plane above. It is flipped back
                                         ' before it is drawn and stored as the new position.
                                         tmp.FlipPlane(ActivePlane)
-                                        cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 2, .Coord = New Point3D(tmp, minus1), .Laser = laser_is_fired})
-                                        WAreaXYZ.AddSafe(tmp, minus1)
-                                        llastpoint.Update(tmp)
+                                        cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 2, .Coord = New Point3D(tmp, offsetxyz), .Laser = laser_is_fired})
+                                        WAreaXYZ.AddSafe(tmp, offsetxyz)
+                                        lastxyz.Update(tmp)
                                     End If
                                     nGroup1 = t
                                     lastmotion = nGroup1
@@ -1132,44 +1132,44 @@ Class GCode
                                 Case "G28"
                                 Case "G28.1"
                                 Case "G31"
-                                    tmp.SetTo(llastpoint)
+                                    tmp.SetTo(lastxyz)
                                     If isabsolute Then
                                         tmp.Update(cmd.XYZ)
                                     Else
                                         tmp.Add(cmd.XYZ)
                                     End If
-                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 31, .Coord = New Point3D(tmp, minus1)})
+                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 31, .Coord = New Point3D(tmp, offsetxyz)})
                                     ' Target first, then the current point back again: the probe
                                     ' is shown as an out-and-back move, and the position and
                                     ' bounds are not changed.
-                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 31, .Coord = New Point3D(llastpoint, minus1)})
+                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 31, .Coord = New Point3D(lastxyz, offsetxyz)})
                                 Case "G33"
                                     If Not (cmd.HasX Or cmd.HasZ) Then cWarning.Add(New TDebugMessage() With {.Code = eWarning.General, .PC = PC, .Str1 = t & ": at least X or Z required"})
                                     If Not cmd.HasK Then cWarning.Add(New TDebugMessage() With {.Code = eWarning.General, .PC = PC, .Str1 = t & ": K missing"})
-                                    tmp.SetTo(llastpoint)
+                                    tmp.SetTo(lastxyz)
                                     If isabsolute Then
                                         tmp.Update(cmd.XYZ)
                                     Else
                                         tmp.Add(cmd.XYZ)
                                     End If
-                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 33, .Coord = New Point3D(tmp, minus1)})
-                                    WAreaXYZ.AddSafe(tmp, minus1)
-                                    llastpoint.Update(tmp)
+                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 33, .Coord = New Point3D(tmp, offsetxyz)})
+                                    WAreaXYZ.AddSafe(tmp, offsetxyz)
+                                    lastxyz.Update(tmp)
                                 Case "G33.1", "G33.2"
                                     If Not cmd.HasZ Then cWarning.Add(New TDebugMessage() With {.Code = eWarning.General, .PC = PC, .Str1 = t & ": Z missing"})
                                     If Not cmd.HasK Then cWarning.Add(New TDebugMessage() With {.Code = eWarning.General, .PC = PC, .Str1 = t & ": K missing"})
-                                    tmp.SetTo(llastpoint)
+                                    tmp.SetTo(lastxyz)
                                     If isabsolute Then
                                         tmp.Update(cmd.XYZ)
                                     Else
                                         tmp.Add(cmd.XYZ)
                                     End If
-                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 3301, .Coord = New Point3D(tmp, minus1)})
-                                    WAreaXYZ.AddSafe(tmp, minus1)
+                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 3301, .Coord = New Point3D(tmp, offsetxyz)})
+                                    WAreaXYZ.AddSafe(tmp, offsetxyz)
                                     ' Drawn to the target and back to the start, so the position
                                     ' after the tapping cycle stays where it was.
-                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 3301, .Coord = New Point3D(llastpoint, minus1)})
-                                    WAreaXYZ.AddSafe(llastpoint, minus1)
+                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 3301, .Coord = New Point3D(lastxyz, offsetxyz)})
+                                    WAreaXYZ.AddSafe(lastxyz, offsetxyz)
                             'Cutter compensation
                                 Case "G40", "G41", "G42"
                                     If t <> "G40" Then cWarning.Add(New TDebugMessage() With {.Code = eWarning.NotSupported, .PC = PC, .Str1 = t}) : bUCCNC = False
@@ -1186,14 +1186,14 @@ Class GCode
                                     ' Old G52 offset added back, then new one subtracted: at X10
                                     ' with G52 X2, a new G52 X5 gives X7, and 7 + 5 still equals
                                     ' the old 10 + 2.
-                                    llastpoint.Add(g52offset)
+                                    lastxyz.Add(g52offset)
                                     g52offset.Update(cmd.XYZ)
-                                    minus1 = New Point3D(g52offset, g92offset)
-                                    llastpoint.Subtract(cmd.XYZ)
-                                    lastpoint.Add(g52offsetABC)
+                                    offsetxyz = New Point3D(g52offset, g92offset)
+                                    lastxyz.Subtract(cmd.XYZ)
+                                    lastabc.Add(g52offsetABC)
                                     g52offsetABC.Update(cmd.ABC)
-                                    minus2 = New Point3D(g52offsetABC, g92offsetABC)
-                                    lastpoint.Subtract(cmd.ABC)
+                                    offsetabc = New Point3D(g52offsetABC, g92offsetABC)
+                                    lastabc.Subtract(cmd.ABC)
                                     debug.G52Offset.Update(g52offset)
                             'Machine coord
                                 Case "G53"
@@ -1216,10 +1216,10 @@ Class GCode
                                     ' Passes are drawn only with a positive depth step J and a
                                     ' depth K: J of 0 or less never reaches K.
                                     If cmd.IJK.X < 0 And cmd.IJK.Y > 0 And cmd.IJK.Z.HasValue Then
-                                        startx = llastpoint.X
+                                        startx = lastxyz.X
                                         cutstep = cmd.IJK.Y
                                         threaddepth = cmd.IJK.Z
-                                        newpoint = New Point3D(startx + cmd.IJK.X, 0, llastpoint.Z)
+                                        newpoint = New Point3D(startx + cmd.IJK.X, 0, lastxyz.Z)
                                         newpoint2 = New Point3D(newpoint.X - threaddepth, 0, cmd.XYZ.Z)
                                         depth = 0.0
                                         zshift = 0.0
@@ -1239,7 +1239,7 @@ Class GCode
                                                     exittaper = cmd.ParE
                                             End Select
                                         End If
-                                        tmp.SetTo(llastpoint)
+                                        tmp.SetTo(lastxyz)
                                         ' The depth grows by J per pass, and the pass that would
                                         ' pass K is clamped to K. With K=1 and J=0.4, passes cut
                                         ' at 0.4, 0.8 and 1.0.
@@ -1251,30 +1251,30 @@ Class GCode
                                             Else
                                                 tmp.X = newpoint.X - depth + threaddepth
                                             End If
-                                            cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 1, .Coord = New Point3D(tmp, minus1)})
-                                            WAreaXYZ.AddSafe(tmp, minus1)
+                                            cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 1, .Coord = New Point3D(tmp, offsetxyz)})
+                                            WAreaXYZ.AddSafe(tmp, offsetxyz)
                                             If entrytaper <> 0 Then
                                                 tmp.X = newpoint.X - depth
                                                 tmp.Z = newpoint.Z - entrytaper - zshift
-                                                cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 76, .Coord = New Point3D(tmp, minus1)})
-                                                WAreaXYZ.AddSafe(tmp, minus1)
+                                                cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 76, .Coord = New Point3D(tmp, offsetxyz)})
+                                                WAreaXYZ.AddSafe(tmp, offsetxyz)
                                             End If
                                             If exittaper = 0 Then
                                                 tmp.Z = newpoint2.Z - zshift
                                             Else
                                                 tmp.Z = newpoint2.Z + exittaper - zshift
                                             End If
-                                            cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 76, .Coord = New Point3D(tmp, minus1)})
-                                            WAreaXYZ.AddSafe(tmp, minus1)
+                                            cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 76, .Coord = New Point3D(tmp, offsetxyz)})
+                                            WAreaXYZ.AddSafe(tmp, offsetxyz)
                                             If exittaper <> 0 Then
                                                 tmp.X = newpoint.X - depth + threaddepth
                                                 tmp.Z = newpoint2.Z - zshift
-                                                cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 76, .Coord = New Point3D(tmp, minus1)})
-                                                WAreaXYZ.AddSafe(tmp, minus1)
+                                                cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 76, .Coord = New Point3D(tmp, offsetxyz)})
+                                                WAreaXYZ.AddSafe(tmp, offsetxyz)
                                             End If
                                             tmp.X = startx - depth
-                                            cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 0, .Coord = New Point3D(tmp, minus1)})
-                                            WAreaXYZ.AddSafe(tmp, minus1)
+                                            cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 0, .Coord = New Point3D(tmp, offsetxyz)})
+                                            WAreaXYZ.AddSafe(tmp, offsetxyz)
                                             If newpoint.X - depth > newpoint2.X Then
                                                 ' Q shifts each pass's Z start by tan(Q°) times the
                                                 ' depth. Q=30 at depth 0.4 gives a shift of about 0.23.
@@ -1286,11 +1286,11 @@ Class GCode
                                                     End If
                                                 End If
                                                 tmp.Z = newpoint.Z - zshift
-                                                cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 0, .Coord = New Point3D(tmp, minus1)})
-                                                WAreaXYZ.AddSafe(tmp, minus1)
+                                                cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 0, .Coord = New Point3D(tmp, offsetxyz)})
+                                                WAreaXYZ.AddSafe(tmp, offsetxyz)
                                             End If
                                         End While
-                                        llastpoint.Update(tmp)
+                                        lastxyz.Update(tmp)
                                     End If
                                 Case "G80"
                                     ' G80 only restores the last plain motion when a canned cycle
@@ -1345,11 +1345,11 @@ Class GCode
                                         ' cannedxyz holds only the axes actually given, so a line
                                         ' without Z keeps the Z bottom held in cannedpt.
                                         cannedxyz = New Point3D(cmd.XYZ, cmd.HasX, cmd.HasY, cmd.HasZ)
-                                        plus1.SetTo(llastpoint)
+                                        startpoint.SetTo(lastxyz)
                                         ' In incremental mode each L repeat adds the increment
                                         ' again, so the holes step along. In absolute mode every
                                         ' repeat drills the same point.
-                                        target.SetTo(llastpoint)
+                                        target.SetTo(lastxyz)
                                         If isabsolute Then
                                             target.Update(cmd.XYZ)
                                         Else
@@ -1363,48 +1363,48 @@ Class GCode
                                         ' flipped back at the end of each pass. The two flips must
                                         ' stay paired.
                                         cannedpt.FlipPlane(ActivePlane)
-                                        plus1.FlipPlane(ActivePlane)
+                                        startpoint.FlipPlane(ActivePlane)
                                         target.FlipPlane(ActivePlane)
                                         ' A Z given on this line becomes the new hole bottom. With
                                         ' no Z ever given, 0 is used with a warning.
                                         If cannedxyz.Z.HasValue Then cannedpt.Z = cannedxyz.Z
                                         If Not cannedpt.Z.HasValue Then cannedpt.Z = 0 : cWarning.Add(New TDebugMessage() With {.Code = eWarning.General, .PC = PC, .Str1 = t & ": X/Y/Z missing"})
                                         'Current position is below R, lift it to R level first
-                                        If plus1.Z < R Then
-                                            tmp.SetTo(plus1)
+                                        If startpoint.Z < R Then
+                                            tmp.SetTo(startpoint)
                                             tmp.Z = R
-                                            plus2.SetTo(tmp.GetFlippedTo(ActivePlane), minus1)
-                                            cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 83, .Coord = New Point3D(plus2)})
-                                            WAreaXYZ.AddSafe(plus2)
-                                            plus1.Update(tmp)
+                                            drawpoint.SetTo(tmp.GetFlippedTo(ActivePlane), offsetxyz)
+                                            cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 83, .Coord = New Point3D(drawpoint)})
+                                            WAreaXYZ.AddSafe(drawpoint)
+                                            startpoint.Update(tmp)
                                         End If
 
-                                        If plus1.X <> target.X Or plus1.Y <> target.Y Then
-                                            tmp.SetTo(plus1)
+                                        If startpoint.X <> target.X Or startpoint.Y <> target.Y Then
+                                            tmp.SetTo(startpoint)
                                             tmp.X = target.X
                                             tmp.Y = target.Y
-                                            plus2.SetTo(tmp.GetFlippedTo(ActivePlane), minus1)
-                                            cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 83, .Coord = New Point3D(plus2)})
-                                            WAreaXYZ.AddSafe(plus2)
-                                            plus1.Update(tmp)
+                                            drawpoint.SetTo(tmp.GetFlippedTo(ActivePlane), offsetxyz)
+                                            cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 83, .Coord = New Point3D(drawpoint)})
+                                            WAreaXYZ.AddSafe(drawpoint)
+                                            startpoint.Update(tmp)
                                         End If
                                         target.Z = cannedpt.Z
-                                        plus2.SetTo(target.GetFlippedTo(ActivePlane), minus1)
-                                        cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 83, .Coord = New Point3D(plus2)})
-                                        WAreaXYZ.AddSafe(plus2)
+                                        drawpoint.SetTo(target.GetFlippedTo(ActivePlane), offsetxyz)
+                                        cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 83, .Coord = New Point3D(drawpoint)})
+                                        WAreaXYZ.AddSafe(drawpoint)
                                         ' G98 (keep_retract) returns to the height the hole
                                         ' started from. G99 returns to R.
                                         If keep_retract And firstpoint Then
-                                            target.Z = plus1.Z
+                                            target.Z = startpoint.Z
                                         Else
                                             target.Z = R
                                         End If
-                                        plus2.SetTo(target.GetFlippedTo(ActivePlane), minus1)
-                                        cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 83, .Coord = New Point3D(plus2)})
-                                        WAreaXYZ.AddSafe(plus2)
+                                        drawpoint.SetTo(target.GetFlippedTo(ActivePlane), offsetxyz)
+                                        cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 83, .Coord = New Point3D(drawpoint)})
+                                        WAreaXYZ.AddSafe(drawpoint)
 
                                         cannedpt.FlipPlane(ActivePlane)
-                                        llastpoint.Update(target.GetFlippedTo(ActivePlane))
+                                        lastxyz.Update(target.GetFlippedTo(ActivePlane))
                                     Next
                                 Case "G90"
                                     isabsolute = True
@@ -1421,46 +1421,46 @@ Class GCode
                                     debug.AbsArcCentre = t
                                 Case "G92"
                                     If Not (g52offset.IsAllZero And g52offsetABC.IsAllZero) Then cWarning.Add(New TDebugMessage() With {.Code = eWarning.General, .PC = PC, .Str1 = "G92 used when G52 is active"})
-                                    tmp.SetTo(llastpoint)
+                                    tmp.SetTo(lastxyz)
                                     tmp.Update(cmd.XYZ)
                                     ' G92 adds the difference between the current and the
                                     ' requested position. At X10, G92 X0 adds 10 to the offset and
                                     ' the position becomes 0.
-                                    If cmd.XYZ.X IsNot Nothing Then g92offset.X += llastpoint.X - cmd.XYZ.X
-                                    If cmd.XYZ.Y IsNot Nothing Then g92offset.Y += llastpoint.Y - cmd.XYZ.Y
-                                    If cmd.XYZ.Z IsNot Nothing Then g92offset.Z += llastpoint.Z - cmd.XYZ.Z
-                                    minus1 = New Point3D(g52offset, g92offset)
-                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 52, .Coord = New Point3D(tmp, minus1)})
-                                    WAreaXYZ.AddSafe(tmp, minus1)
-                                    llastpoint.Update(tmp)
+                                    If cmd.XYZ.X IsNot Nothing Then g92offset.X += lastxyz.X - cmd.XYZ.X
+                                    If cmd.XYZ.Y IsNot Nothing Then g92offset.Y += lastxyz.Y - cmd.XYZ.Y
+                                    If cmd.XYZ.Z IsNot Nothing Then g92offset.Z += lastxyz.Z - cmd.XYZ.Z
+                                    offsetxyz = New Point3D(g52offset, g92offset)
+                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 52, .Coord = New Point3D(tmp, offsetxyz)})
+                                    WAreaXYZ.AddSafe(tmp, offsetxyz)
+                                    lastxyz.Update(tmp)
                                     debug.G92Offset.Update(g92offset)
-                                    tmp1.SetTo(lastpoint)
+                                    tmp1.SetTo(lastabc)
                                     tmp1.Update(cmd.ABC)
 
-                                    If cmd.ABC.X IsNot Nothing Then g92offsetABC.X += lastpoint.X - cmd.ABC.X
-                                    If cmd.ABC.Y IsNot Nothing Then g92offsetABC.Y += lastpoint.Y - cmd.ABC.Y
-                                    If cmd.ABC.Z IsNot Nothing Then g92offsetABC.Z += lastpoint.Z - cmd.ABC.Z
-                                    minus2 = New Point3D(g52offsetABC, g92offsetABC)
-                                    WAreaABC.AddSafe(tmp1, minus2)
-                                    lastpoint.Update(tmp1)
+                                    If cmd.ABC.X IsNot Nothing Then g92offsetABC.X += lastabc.X - cmd.ABC.X
+                                    If cmd.ABC.Y IsNot Nothing Then g92offsetABC.Y += lastabc.Y - cmd.ABC.Y
+                                    If cmd.ABC.Z IsNot Nothing Then g92offsetABC.Z += lastabc.Z - cmd.ABC.Z
+                                    offsetabc = New Point3D(g52offsetABC, g92offsetABC)
+                                    WAreaABC.AddSafe(tmp1, offsetabc)
+                                    lastabc.Update(tmp1)
                                 Case "G92.1"
                                     If Not (g52offset.IsAllZero And g52offsetABC.IsAllZero) Then cWarning.Add(New TDebugMessage() With {.Code = eWarning.General, .PC = PC, .Str1 = "G92.1 used when G52 is active"})
-                                    tmp.SetTo(llastpoint)
+                                    tmp.SetTo(lastxyz)
                                     ' G92.1 adds the offset back into the position before clearing
                                     ' it, so the point stays where it was.
                                     tmp.Add(g92offset)
                                     g92offset.SetTo(0, 0, 0)
-                                    minus1 = New Point3D(g52offset, g92offset)
-                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 52, .Coord = New Point3D(tmp, minus1)})
-                                    WAreaXYZ.AddSafe(tmp, minus1)
-                                    llastpoint.Update(tmp)
+                                    offsetxyz = New Point3D(g52offset, g92offset)
+                                    cView.Add(New ViewElement With {.LineNo = debug.DebugPC, .GCode = 52, .Coord = New Point3D(tmp, offsetxyz)})
+                                    WAreaXYZ.AddSafe(tmp, offsetxyz)
+                                    lastxyz.Update(tmp)
                                     debug.G92Offset.Update(g92offset)
-                                    tmp1.SetTo(lastpoint)
+                                    tmp1.SetTo(lastabc)
                                     tmp1.Add(g92offsetABC)
                                     g92offsetABC.SetTo(0, 0, 0)
-                                    minus2 = New Point3D(g52offsetABC, g92offsetABC)
-                                    WAreaABC.AddSafe(tmp1, minus2)
-                                    lastpoint.Update(tmp1)
+                                    offsetabc = New Point3D(g52offsetABC, g92offsetABC)
+                                    WAreaABC.AddSafe(tmp1, offsetabc)
+                                    lastabc.Update(tmp1)
                                 Case "G93", "G94"
                                     If t <> "G94" Then cWarning.Add(New TDebugMessage() With {.Code = eWarning.NotSupported, .PC = PC, .Str1 = t}) : bUCCNC = False
                                 Case "G98"
@@ -1605,7 +1605,7 @@ Class GCode
                         Next
 
                         'Path kimenet (nGroup1 = G0 G1 G2 G3 G33 ...), t = utolso GCode
-                        debug.CurrCoords.Update(llastpoint)
+                        debug.CurrCoords.Update(lastxyz)
                         debug.Group1 = nGroup1
 
                         ' debug is reused for every line, so a copy is stored. Later changes must
